@@ -7,7 +7,7 @@ Imports MinoLix.Web.Presenters
 Imports MinoLix.Web.Views
 Imports MinoLix.Web.ApplicationObjects
 
-Partial Class mobile_CydeTec_step1cont
+Partial Public Class mobile_CydeTec_step1cont
     Inherits BasePage
     Implements IMembershipView, IStep1View, IAddressValidateView
 
