@@ -58,8 +58,8 @@ Public Class SiteTests
         Return Regex.Match(tag, " " & name & "=""([^""]*)""").Groups(1).Value
     End Function
 
-    Private Sub Enter(ByVal address As String, ByVal zip As String, Optional ByVal button As String = "btnNext")
-        Click(button, "txtAddress", address, "txtAptNumber", "", "txtCity", "Springfield", "ddlState", "IL", "txtZipCode", zip,
+    Private Sub Enter(ByVal address As String, ByVal zip As String)
+        Click("btnNext", "txtAddress", address, "txtAptNumber", "", "txtCity", "Springfield", "ddlState", "IL", "txtZipCode", zip,
               "txtArea", "555", "txtPrefix", "987", "txtExtension", "6543")
     End Sub
 
@@ -116,6 +116,7 @@ Public Class SiteTests
         SignIn("saver")
         Open()
         Enter("456 oak avenue", "62704")
+        Assert.Contains("456 oak avenue <br />Springfield, IL 62704", page)
         Assert.Contains("456 OAK AVE <br />SPRINGFIELD, IL 62704", page)
         Click("mpeAddrValidate$btnSuggested")
         AssertSavedAndRedirected("0", "456 OAK AVE")
