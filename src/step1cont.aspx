@@ -7,6 +7,7 @@
 <head runat="server">
     <meta name="viewport" content="width=device-width, initial-scale=1" />
     <style>
+        .baseControl { display: block; margin: 4px 0; }
         .requiredCSS { border: 1px solid #c00; }
         .popup { position: fixed; top: 15%; left: 5%; right: 5%; padding: 1em; background: #fff; border: 2px solid #333; }
     </style>
@@ -16,17 +17,17 @@
     <h2>Mailing Address</h2>
     <asp:TextBox ID="txtAddress" runat="server" CssClass="baseControl" />
     <ajaxToolkit:TextBoxWatermarkExtender ID="tbwAddress" runat="server" TargetControlID="txtAddress" WatermarkText="Street Address" />
-    <asp:RequiredFieldValidator ID="rfvAddress" runat="server" ControlToValidate="txtAddress" ErrorMessage="Address is required." />
+    <asp:RequiredFieldValidator ID="rfvAddress" runat="server" ControlToValidate="txtAddress" ErrorMessage="Address is required." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="vceAddress" runat="server" TargetControlID="rfvAddress" />
-    <asp:RegularExpressionValidator ID="RegExpValAddress" runat="server" ControlToValidate="txtAddress" ValidationExpression="[\w\s.,#'/-]+" ErrorMessage="Address contains invalid characters." />
+    <asp:RegularExpressionValidator ID="RegExpValAddress" runat="server" ControlToValidate="txtAddress" ValidationExpression="[\w\s.,#'/-]+" ErrorMessage="Address contains invalid characters." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValidatorCalloutExtender25" runat="server" TargetControlID="RegExpValAddress" />
     <asp:TextBox ID="txtAptNumber" runat="server" CssClass="baseControl" />
     <ajaxToolkit:TextBoxWatermarkExtender ID="tbwAptNumber" runat="server" TargetControlID="txtAptNumber" WatermarkText="Apt/Suite" />
     <asp:TextBox ID="txtCity" runat="server" CssClass="baseControl" />
     <ajaxToolkit:TextBoxWatermarkExtender ID="tbwCity" runat="server" TargetControlID="txtCity" WatermarkText="City" />
-    <asp:RequiredFieldValidator ID="rfvCity" runat="server" ControlToValidate="txtCity" ErrorMessage="City is required." />
+    <asp:RequiredFieldValidator ID="rfvCity" runat="server" ControlToValidate="txtCity" ErrorMessage="City is required." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="vceCity" runat="server" TargetControlID="rfvCity" />
-    <asp:RegularExpressionValidator ID="RegExpValCity" runat="server" ControlToValidate="txtCity" ValidationExpression="[a-zA-Z\s.'-]+" ErrorMessage="City contains invalid characters." />
+    <asp:RegularExpressionValidator ID="RegExpValCity" runat="server" ControlToValidate="txtCity" ValidationExpression="[a-zA-Z\s.'-]+" ErrorMessage="City contains invalid characters." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValidatorCalloutExtender12" runat="server" TargetControlID="RegExpValCity" />
     <asp:DropDownList ID="ddlState" runat="server">
         <asp:ListItem Value="">State</asp:ListItem>
@@ -37,13 +38,13 @@
         <asp:ListItem>OK</asp:ListItem><asp:ListItem>OR</asp:ListItem><asp:ListItem>PA</asp:ListItem><asp:ListItem>RI</asp:ListItem><asp:ListItem>SC</asp:ListItem><asp:ListItem>SD</asp:ListItem><asp:ListItem>TN</asp:ListItem><asp:ListItem>TX</asp:ListItem><asp:ListItem>UT</asp:ListItem>
         <asp:ListItem>VT</asp:ListItem><asp:ListItem>VA</asp:ListItem><asp:ListItem>WA</asp:ListItem><asp:ListItem>WV</asp:ListItem><asp:ListItem>WI</asp:ListItem><asp:ListItem>WY</asp:ListItem>
     </asp:DropDownList>
-    <asp:RequiredFieldValidator ID="rfvState" runat="server" ControlToValidate="ddlState" ErrorMessage="State is required." />
+    <asp:RequiredFieldValidator ID="rfvState" runat="server" ControlToValidate="ddlState" ErrorMessage="State is required." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="vceState" runat="server" TargetControlID="rfvState" />
     <asp:TextBox ID="txtZipCode" runat="server" CssClass="baseControl" />
     <ajaxToolkit:TextBoxWatermarkExtender ID="tbwZipCode" runat="server" TargetControlID="txtZipCode" WatermarkText="ZIP Code" />
-    <asp:RequiredFieldValidator ID="rfvZipCode" runat="server" ControlToValidate="txtZipCode" ErrorMessage="ZIP Code is required." />
+    <asp:RequiredFieldValidator ID="rfvZipCode" runat="server" ControlToValidate="txtZipCode" ErrorMessage="ZIP Code is required." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="vceZipCode" runat="server" TargetControlID="rfvZipCode" />
-    <asp:RegularExpressionValidator ID="rfvZipCodePart2" runat="server" ControlToValidate="txtZipCode" ValidationExpression="\d{5}(-\d{4})?" ErrorMessage="ZIP Code must be 5 digits or ZIP+4." />
+    <asp:RegularExpressionValidator ID="rfvZipCodePart2" runat="server" ControlToValidate="txtZipCode" ValidationExpression="\d{5}(-\d{4})?" ErrorMessage="ZIP Code must be 5 digits or ZIP+4." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValidatorCalloutExtender18" runat="server" TargetControlID="rfvZipCodePart2" />
     <h2>Phone</h2>
     <asp:TextBox ID="txtArea" runat="server" MaxLength="3" Width="3em" />
@@ -52,17 +53,17 @@
     <ajaxToolkit:TextBoxWatermarkExtender ID="TextBoxWatermarkExtender7" runat="server" TargetControlID="txtArea" WatermarkText="###" />
     <ajaxToolkit:TextBoxWatermarkExtender ID="TextBoxWatermarkExtender8" runat="server" TargetControlID="txtPrefix" WatermarkText="###" />
     <ajaxToolkit:TextBoxWatermarkExtender ID="TextBoxWatermarkExtender9" runat="server" TargetControlID="txtExtension" WatermarkText="####" />
-    <asp:RequiredFieldValidator ID="rfvArea" runat="server" ControlToValidate="txtArea" ErrorMessage="Area code is required." />
+    <asp:RequiredFieldValidator ID="rfvArea" runat="server" ControlToValidate="txtArea" ErrorMessage="Area code is required." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="vceArea" runat="server" TargetControlID="rfvArea" />
-    <asp:RegularExpressionValidator ID="rfvCheckArea" runat="server" ControlToValidate="txtArea" ValidationExpression="\d{3}" ErrorMessage="Area code must be 3 digits." />
+    <asp:RegularExpressionValidator ID="rfvCheckArea" runat="server" ControlToValidate="txtArea" ValidationExpression="\d{3}" ErrorMessage="Area code must be 3 digits." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValidatorCalloutExtender22" runat="server" TargetControlID="rfvCheckArea" />
-    <asp:RequiredFieldValidator ID="rfvPrefix" runat="server" ControlToValidate="txtPrefix" ErrorMessage="Phone prefix is required." />
+    <asp:RequiredFieldValidator ID="rfvPrefix" runat="server" ControlToValidate="txtPrefix" ErrorMessage="Phone prefix is required." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="vcePrefix" runat="server" TargetControlID="rfvPrefix" />
-    <asp:RegularExpressionValidator ID="rfcCheckPrefix" runat="server" ControlToValidate="txtPrefix" ValidationExpression="\d{3}" ErrorMessage="Phone prefix must be 3 digits." />
+    <asp:RegularExpressionValidator ID="rfcCheckPrefix" runat="server" ControlToValidate="txtPrefix" ValidationExpression="\d{3}" ErrorMessage="Phone prefix must be 3 digits." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValidatorCalloutExtender23" runat="server" TargetControlID="rfcCheckPrefix" />
-    <asp:RequiredFieldValidator ID="rfvExtension" runat="server" ControlToValidate="txtExtension" ErrorMessage="Phone line number is required." />
+    <asp:RequiredFieldValidator ID="rfvExtension" runat="server" ControlToValidate="txtExtension" ErrorMessage="Phone line number is required." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValidatorCalloutExtender1" runat="server" TargetControlID="rfvExtension" />
-    <asp:RegularExpressionValidator ID="rfcCheckExtension" runat="server" ControlToValidate="txtExtension" ValidationExpression="\d{4}" ErrorMessage="Phone line number must be 4 digits." />
+    <asp:RegularExpressionValidator ID="rfcCheckExtension" runat="server" ControlToValidate="txtExtension" ValidationExpression="\d{4}" ErrorMessage="Phone line number must be 4 digits." Display="Dynamic" />
     <ajaxToolkit:ValidatorCalloutExtender ID="ValidatorCalloutExtender24" runat="server" TargetControlID="rfcCheckExtension" />
     <p>
         <asp:Button ID="btnBack" runat="server" Text="Back" OnClick="btnBack_Click" CausesValidation="false" />
