@@ -250,14 +250,13 @@ Partial Public Class mobile_CydeTec_step1cont
                     ddlState.SelectedValue = value.State
                     txtZipCode.Text = value.Zip
 
-                    ' Requires at least two dashes, the form SaveUserProfile writes, since arr(2)
-                    ' is read.
+                    ' SaveUserProfile writes two dashes; with fewer the line box stays empty.
                     If Not value.Phone Is Nothing _
                     AndAlso value.Phone.Contains("-") Then
                         Dim arr As String() = value.Phone.Split("-"c)
                         txtArea.Text = arr(0)
                         txtPrefix.Text = arr(1)
-                        txtExtension.Text = arr(2)
+                        txtExtension.Text = If(arr.Length > 2, arr(2), String.Empty)
                     End If
 
                     ' LoadUserData reads UserID right after this setter runs, so it must be set
@@ -490,10 +489,12 @@ Partial Public Class mobile_CydeTec_step1cont
 
         ' This refreshes _userInformation through the LoginUserInformation setter. On a postback
         ' that setter leaves the text boxes alone, so the user's typed values survive. The setter
-        ' ignores Nothing, so a Nothing result leaves _userInformation unassigned on this request.
+        ' ignores Nothing, so a Nothing result leaves _userInformation unassigned on this request
+        ' and the save fails.
         membershipPresenter.GetExistingUserInformation(userLogin)
 
         Dim userInfo As UserInformation = _userInformation
+        If userInfo Is Nothing Then Return False
 
         userInfo.Address = txtAddress.Text.Trim
         userInfo.ApartmentSuite = txtAptNumber.Text.Trim

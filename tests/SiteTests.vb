@@ -83,6 +83,14 @@ Public Class SiteTests
     End Sub
 
     <Fact>
+    Public Sub StoredPhoneWithOneDashFillsTwoBoxes()
+        SignIn("onedash")
+        Open()
+        Dim fields = Form()
+        Assert.Equal({"555", "1234", ""}, {fields("txtArea"), fields("txtPrefix"), fields("txtExtension")})
+    End Sub
+
+    <Fact>
     Public Sub VisitorGetsEmptyForm()
         Open()
         Assert.Equal(Net.HttpStatusCode.OK, response.StatusCode)
