@@ -516,7 +516,7 @@ Partial Public Class mobile_CydeTec_step1cont
     End Function
 
     Protected Sub LoadValidatedData(ByVal dataReturn As Step1ValidationItems)
-        Step1ValidationResult = dataReturn.Vaid
+        Step1ValidationResult = dataReturn.Valid
     End Sub
 
 #End Region

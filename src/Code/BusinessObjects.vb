@@ -24,7 +24,7 @@ Namespace MinoLix.Web.BusinessObjects
     End Class
 
     Public Class Step1ValidationItems
-        Public Property Vaid As Integer
+        Public Property Valid As Integer
     End Class
 
     ' Handed to the views by the other steps; this page reads none of their members.
